@@ -39,10 +39,35 @@ Public Module Data_Manager
 	Public Sub CloseFoodData()
 
 		Data_Manager.DB_Foods.Dispose()
+		' A new DataSet, so that the next InitializeFoodData does not fill the old tables twice.
+		DB_Foods = New DataSet
 		DB_FoodConnection.Dispose()
 		DB_FoodInitialized = False
 
 	End Sub
+
+	''' <summary>
+	''' Writes a unit the user defines to Foods.db's UOM with Source CUSTOM, under the next id from
+	''' 65536 up (ids below are built-in units), adds it to the loaded UOM table and returns its id.
+	''' Factor is in multiples of 100 g.
+	''' </summary>
+	Public Function AddCustomUOM(Desc As String, Factor As Double) As Long
+		Dim cmd As New SQLiteCommand("INSERT INTO UOM (UOM_ID, [Desc], Factor, Source)
+SELECT Max(65535, IfNull(Max(UOM_ID), 0)) + 1, @Desc, @Factor, 'CUSTOM' FROM UOM;
+SELECT last_insert_rowid();", DB_FoodConnection)
+		cmd.Parameters.AddWithValue("@Desc", Desc)
+		cmd.Parameters.AddWithValue("@Factor", Factor)
+		Dim lngID As Long = CLng(cmd.ExecuteScalar())
+		cmd.Dispose()
+
+		Dim row As DataRow = DB_Foods.Tables("UOM").NewRow
+		row("UOM_ID") = lngID
+		row("Desc") = Desc
+		row("Factor") = Factor
+		row("Source") = "CUSTOM"
+		DB_Foods.Tables("UOM").Rows.Add(row)
+		Return lngID
+	End Function
 #End Region
 
 

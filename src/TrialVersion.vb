@@ -9,7 +9,7 @@ Module TrialVersion
     Public Property IsTrial As Boolean
 
     Public Sub CheckTrial()
-        Dim config As DataRow = Dataset.Tables("Config").Rows(0)
+        Dim config As DataRow = Data_Plans.Dataset.Tables("Config").Rows(0)
         Dim ActivationCode As String = ""
         Dim ActivationID As String = GetActivationID()
 

@@ -71,7 +71,6 @@ Namespace My
         End Property
 
         <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")>
         <Global.System.Runtime.CompilerServices.CompilerGenerated()>
         Friend NotInheritable Class MyWindows
 
