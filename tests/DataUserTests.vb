@@ -1,0 +1,43 @@
+Public Class DataUserTests
+    Implements IDisposable
+
+    Public Sub New()
+        EmptyDataFolder()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EmptyDataFolder()
+    End Sub
+
+    <Fact>
+    Public Sub NewPlanFileOpensAndSavesDaysAndEntriesAtOnce()
+        Dim strFile As String = Data_User.CreateNew()
+        Assert.Equal("User1.db", strFile)
+        Data_User.Initialize(strFile)
+
+        Dim day As DataRow = Data_User.Dataset.Tables("Days").NewRow
+        day("DayDate") = New Date(2026, 12, 1)
+        Data_User.Dataset.Tables("Days").Rows.Add(day)
+        Assert.Equal(1L, day("Day_ID"))
+
+        Dim entry As DataRow = Data_User.Dataset.Tables("Entries").NewRow
+        entry("fkDay_ID") = day("Day_ID")
+        entry("FoodDesc") = "Oats"
+        entry("FoodPortion") = 1.5
+        entry("UOMFactor") = 2
+        entry("FoodKcals") = 100
+        entry("FoodCarbs") = 20
+        Data_User.Dataset.Tables("Entries").Rows.Add(entry)
+        Assert.Equal(1L, entry("Entry_ID"))
+
+        ' The totals follow portion and factor: 20 carbs x 1.5 x 2 = 60.
+        Assert.Equal(60.0, entry("TotalCarbs"))
+        Assert.Equal(300.0, entry("TotalCals"))
+
+        Assert.Equal("Oats", ReadScalar(strFile, "SELECT FoodDesc FROM Entries WHERE Entry_ID = 1 AND fkDay_ID = 1"))
+        Assert.Equal(1L, ReadScalar(strFile, "SELECT Count(*) FROM Days"))
+        ' The next plan file takes the next number.
+        Assert.Equal("User2.db", Data_User.CreateNew())
+    End Sub
+
+End Class
