@@ -12,6 +12,7 @@ Friend Module Data_Foods
     Dim boolFoodAdding As Boolean
 
     Public Sub Initialize()
+        CreateNew()
         Connection = New SQLiteConnection(ConnectionStringPrefix & "Foods.db;Pooling=false")
         Connection.Open()
         Dataset = New DataSet()
@@ -84,5 +85,47 @@ Friend Module Data_Foods
         Connection.Dispose()
         Dataset.Dispose()
         Initialized = False
+    End Sub
+
+    ''' <summary>
+    ''' Creates Foods.db when it is missing, with the CUSTOM source of the user's own foods and the
+    ''' built-in unit gram. ImportFoods copies a food file's tables with INSERT ... SELECT *, so the
+    ''' column order is part of that file format.
+    ''' </summary>
+    Public Sub CreateNew()
+        Dim s As String = "
+CREATE TABLE Sources (
+    Source        TEXT PRIMARY KEY,
+    SourceDesc    TEXT,
+    SourceVersion TEXT,
+    SourcePic     BLOB NOT NULL
+);
+CREATE TABLE Food (
+    Food_ID INTEGER PRIMARY KEY,
+    [Desc]  TEXT,
+    Brand   TEXT,
+    Portion REAL,
+    Kcals   REAL,
+    Protein REAL,
+    Carbs   REAL,
+    Fat     REAL,
+    Alcohol REAL,
+    Picture BLOB,
+    Source  TEXT REFERENCES Sources (Source) ON DELETE CASCADE
+);
+CREATE TABLE UOM (
+    UOM_ID INTEGER PRIMARY KEY,
+    [Desc] TEXT NOT NULL,
+    Factor REAL NOT NULL,
+    Source TEXT REFERENCES Sources (Source) ON DELETE CASCADE
+);
+CREATE TABLE J_Food_UOM (
+    J_Food_UOM_ID INTEGER PRIMARY KEY,
+    _Food_ID      INTEGER REFERENCES Food (Food_ID) ON DELETE CASCADE,
+    _UOM_ID       INTEGER REFERENCES UOM (UOM_ID) ON DELETE CASCADE
+);
+INSERT INTO Sources VALUES ('CUSTOM', 'Custom foods', '1', " & BlankPicture & ");
+INSERT INTO UOM VALUES (1, 'gram', 0.01, 'CUSTOM');"
+        CreateIfMissing(BasePath & "Foods.db", s)
     End Sub
 End Module

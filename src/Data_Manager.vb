@@ -17,6 +17,7 @@ Public Module Data_Manager
 		' Repeated calls do nothing until CloseFoodData clears the flag, so the tables are filled
 		' only once per open connection.
 		If Not Data_Manager.DB_FoodInitialized Then
+			Data_Foods.CreateNew()
 			Data_Manager.DB_FoodConnection = New SQLiteConnection(ConnectionStringPrefix & "Foods.db;Pooling=True")
 			Data_Manager.DB_FoodConnection.Open()
 

@@ -14,6 +14,7 @@ Friend Module Data_Plans
     Dim boolUserDatabasesAdding As Boolean
 
     Public Sub Initialize()
+        CreateNew()
         ' Plans.db sits under the same prefix as Foods.db.
         Connection = New SQLiteConnection(ConnectionStringPrefix & "Plans.db;Pooling=false")
 
@@ -87,6 +88,26 @@ Friend Module Data_Plans
         Connection.Dispose()
         Dataset.Dispose()
         Initialized = False
+    End Sub
+
+    ''' <summary>
+    ''' Creates Plans.db when it is missing: Config holds exactly one row, with no plan selected
+    ''' (SelectedPlanID 0) and no activation code.
+    ''' </summary>
+    Public Sub CreateNew()
+        Dim s As String = "
+CREATE TABLE Config (
+    Config_ID      INTEGER PRIMARY KEY,
+    SelectedPlanID INTEGER NOT NULL,
+    ActivationCode TEXT
+);
+CREATE TABLE UserDatabases (
+    Database_ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Filename    TEXT,
+    PlanName    TEXT
+);
+INSERT INTO Config (SelectedPlanID) VALUES (0);"
+        CreateIfMissing(BasePath & "Plans.db", s)
     End Sub
 
 End Module

@@ -22,6 +22,7 @@ Module Data_Recipes
         Dim cmdUpdate As SQLiteCommand
 
         'Establish database connection and create dataset
+        CreateNew()
         Connection = New SQLiteConnection(ConnectionStringPrefix & "Recipes.db;Pooling=false")
         Connection.Open()
         Dataset = New Data.DataSet
@@ -233,6 +234,56 @@ Module Data_Recipes
         Initialized = False
     End Sub
 
+
+    ''' <summary>
+    ''' Creates Recipes.db when it is missing, with the CUSTOM source of the user's own meals.
+    ''' Import copies a recipe file's tables with INSERT ... SELECT *, so the column order is part
+    ''' of that file format.
+    ''' </summary>
+    Public Sub CreateNew()
+        Dim s As String = "
+CREATE TABLE Sources (
+    Source        TEXT PRIMARY KEY,
+    SourceDesc    TEXT,
+    SourceVersion TEXT,
+    SourcePic     BLOB NOT NULL
+);
+CREATE TABLE Categories (
+    Category_ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    Category    TEXT
+);
+CREATE TABLE Meals (
+    Meal_ID       INTEGER PRIMARY KEY AUTOINCREMENT,
+    [Desc]        TEXT,
+    fkCategory_ID INTEGER REFERENCES Categories (Category_ID) ON DELETE SET NULL
+                                                              ON UPDATE CASCADE,
+    Directions    TEXT,
+    Picture       BLOB,
+    TotalWeight   REAL,
+    Servings      REAL,
+    WeightUnknown BOOLEAN,
+    UseTotalGrams BOOLEAN,
+    Source        TEXT REFERENCES Sources (Source) ON DELETE CASCADE
+);
+CREATE TABLE MealEntries (
+    MealEntry_ID       INTEGER PRIMARY KEY AUTOINCREMENT,
+    _Meal_ID           INTEGER REFERENCES Meals (Meal_ID) ON DELETE CASCADE,
+    fkRecipe_ID        INTEGER,
+    FoodDesc           TEXT,
+    FoodPortion        REAL,
+    FoodKcals          REAL,
+    FoodProtein        REAL,
+    FoodCarbs          REAL,
+    FoodFat            REAL,
+    FoodAlcohol        REAL,
+    UOMDesc            TEXT,
+    UOMFactor          REAL,
+    Notes              TEXT,
+    MealEntryTimeStamp DATETIME
+);
+INSERT INTO Sources VALUES ('CUSTOM', 'Custom meals and recipes', '1', " & BlankPicture & ");"
+        CreateIfMissing(BasePath & "Recipes.db", s)
+    End Sub
 
     Public Function Import(ByVal strSource As String, ByVal strFileName As String) As Boolean
         Dim cnImp As SQLiteConnection = New SQLiteConnection(ConnectionStringPrefix & "Recipes.db;Pooling=false")

@@ -1,13 +1,5 @@
 Public Class DataUserTests
-    Implements IDisposable
-
-    Public Sub New()
-        EmptyDataFolder()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        EmptyDataFolder()
-    End Sub
+    Inherits EmptyDataFolderTest
 
     <Fact>
     Public Sub NewPlanFileOpensAndSavesDaysAndEntriesAtOnce()

@@ -14,6 +14,15 @@ Module TestData
     ''' </summary>
     Public Sub EmptyDataFolder()
         If Data_User.Initialized Then Data_User.Dispose()
+        If Data_Plans.Initialized Then Data_Plans.Dispose()
+        If Data_Foods.Initialized Then Data_Foods.Dispose()
+        If Data_Recipes.Initialized Then Data_Recipes.Dispose()
+        If Data_Manager.DB_FoodInitialized Then Data_Manager.CloseFoodData()
+        If Data_App.Initialized Then
+            Data_App.Connection.Close()
+            Data_App.Initialized = False
+        End If
+        File.Delete(AppDomain.CurrentDomain.GetData("APPBASE").ToString & "App.db")
         Dim folder As String = Path.GetDirectoryName(BasePath & "x")
         For Each f As String In Directory.GetFiles(folder)
             If f.StartsWith(BasePath) Then File.Delete(f)
@@ -33,3 +42,19 @@ Module TestData
     End Function
 
 End Module
+
+''' <summary>
+''' Each test class that derives from this starts, and leaves, with no database in the data folder.
+''' </summary>
+Public MustInherit Class EmptyDataFolderTest
+    Implements IDisposable
+
+    Public Sub New()
+        EmptyDataFolder()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EmptyDataFolder()
+    End Sub
+
+End Class
