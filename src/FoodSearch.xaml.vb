@@ -250,7 +250,7 @@ Public Class FoodSearch
             ElseIf tabSearch.SelectedItem.Tag = 2 Then
                 ' Meals
                 Dim dr As DataRowView = listMeals.SelectedItem
-                If Not IsDBNull(dr.Item("DescBrand")) Then
+                If Not IsDBNull(dr.Item("Desc")) Then
                     FoodDesc = dr.Item("Desc")
                 End If
                 If IsNumeric(ctlSelectorMeals.txtPortion.Text) Then

@@ -65,7 +65,7 @@ Public Class Journal
         'CollectionViewSource as data source for controls bound to ds.Tables["Days"]
         coDays = New CollectionViewSource With {.Source = ds.Tables("Days").DefaultView}
         coDays.View.SortDescriptions.Add(New ComponentModel.SortDescription("DayDate", ComponentModel.ListSortDirection.Ascending))
-        ' Bindings such as Notes, Weight and DayDate follow the view's CurrentItem, so moving its
+        ' Bindings such as Notes, CurrentWeight and DayDate follow the view's CurrentItem, so moving its
         ' position changes the displayed day.
         DataContext = coDays.View
 

@@ -32,4 +32,39 @@ Public Class DataUserTests
         Assert.Equal("User2.db", Data_User.CreateNew())
     End Sub
 
+    ''' <summary>
+    ''' The Journal page binds its day fields to the current DataRowView of the Days view; each
+    ''' value set there is written to the file at once.
+    ''' </summary>
+    <Fact>
+    Public Sub DayFieldsSetThroughTheDaysViewAreSavedAndWeightConverts()
+        Dim strFile As String = Data_User.CreateNew()
+        Data_User.Initialize(strFile)
+        Dim day As DataRow = Data_User.Dataset.Tables("Days").NewRow
+        day("DayDate") = Date.Today
+        day("WeightKgLb") = 2
+        Data_User.Dataset.Tables("Days").Rows.Add(day)
+
+        Dim view As DataRowView = Data_User.Dataset.Tables("Days").DefaultView(0)
+        view("CurrentWeight") = 150
+        Assert.Equal(68.0389, CDbl(view("WeightKg")), 4)
+        Assert.Equal(150.0, view("WeightLbs"))
+        view("WeightKgLb") = 1L
+        Assert.Equal(150.0, view("WeightKg"))
+        Assert.Equal(330.6934, CDbl(view("WeightLbs")), 4)
+        view("minAerobic") = 30
+        view("descAerobic") = "Walking"
+        view("minResistance") = 15
+        view("descResistance") = "Weight training"
+        view("Water") = 6
+        view("Dairy") = 2
+        view("Fruit") = 4
+        view("Vitamin") = 1
+        view("Oil") = 3
+
+        Assert.Equal("150.0|1|30|Walking|15|Weight training|6|2|4|1|3", ReadScalar(strFile,
+            "SELECT CurrentWeight || '|' || WeightKgLb || '|' || minAerobic || '|' || descAerobic || '|' || minResistance || '|' ||
+                    descResistance || '|' || Water || '|' || Dairy || '|' || Fruit || '|' || Vitamin || '|' || Oil FROM Days"))
+    End Sub
+
 End Class
