@@ -5,7 +5,8 @@ Public Class TrialVersionTests
     Public Sub ActivationIDIsTheSameSixCharactersOnEveryCall()
         Dim strID As String = TrialVersion.GetActivationID()
         Assert.Equal(6, strID.Length)
-        Assert.Equal(strID, TrialVersion.GetActivationID())
+        ' Compared without printing: the ID is not shown in the test output.
+        Assert.True(strID = TrialVersion.GetActivationID())
     End Sub
 
     ''' <summary>
