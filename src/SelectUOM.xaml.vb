@@ -32,7 +32,7 @@ Public Class SelectUOM
     End Sub
 
     Private Sub cmdNewUOM_Click(sender As Object, e As RoutedEventArgs) Handles cmdNewUOM.Click
-        If Len(txtNewDesc.Text) = 0 Or Not IsNumeric(txtNewGrams.Text) OrElse CDbl(txtNewGrams.Text) <= 0 Then
+        If Len(txtNewDesc.Text) = 0 OrElse Not IsNumeric(txtNewGrams.Text) OrElse CDbl(txtNewGrams.Text) <= 0 Then
             MsgBox("Please enter the name of the unit and its weight in grams.", MsgBoxStyle.Exclamation, "Define Unit of Measure")
             Exit Sub
         End If
@@ -54,10 +54,6 @@ Public Class SelectUOM
         _Desc = dvr("Desc")
         _Factor = dvr("Factor")
         Me.Close()
-    End Sub
-
-    Private Sub listUOM_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles listUOM.MouseDoubleClick
-        cmdSelect_Click(sender, e)
     End Sub
 
     Private Sub cmdCancel_Click(sender As Object, e As RoutedEventArgs) Handles cmdCancel.Click
