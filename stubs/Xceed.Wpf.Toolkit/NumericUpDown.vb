@@ -82,7 +82,7 @@ Namespace Xceed.Wpf.Toolkit
             MyBase.OnTextChanged(e)
             If _syncing Then Return
 
-            Dim number As T
+            Dim number As T = Nothing
             _syncing = True
             If String.IsNullOrWhiteSpace(Text) Then
                 Value = Nothing
