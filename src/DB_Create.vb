@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Creates a database file that is missing, with its schema and the rows the code assumes, before
-''' its module opens it: one SQL text run on a new connection, as in Data_User.CreateNew.
+''' its module opens it: one SQL text run on a new connection. Data_User.CreateNew uses it too.
 ''' </summary>
 Module DB_Create
 

@@ -257,11 +257,6 @@ SELECT Days.Day_ID,
 
         strUser = strUser & CStr(intUser) & ".db"
 
-        ' The Databases folder must already exist. Opening the connection creates the empty file.
-        Dim SQConnection = New SQLite.SQLiteConnection(ConnectionStringPrefix + strUser + ";Pooling=false")
-
-        SQConnection.Open()
-
         Dim s As String
         ' All of these statements run as one command. The final INSERT leaves Options with exactly
         ' one default row.
@@ -342,12 +337,7 @@ CREATE INDEX day_id_index ON Entries (
 );
 INSERT INTO Options DEFAULT VALUES;"
 
-        Dim newDB As New SQLite.SQLiteCommand(s, SQConnection)
-        newDB.ExecuteNonQuery()
-        newDB.Dispose()
-
-        SQConnection.Close()
-        SQConnection.Dispose()
+        CreateIfMissing(strPath & strUser, s)
 
         Return strUser
 
