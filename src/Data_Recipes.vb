@@ -286,6 +286,7 @@ INSERT INTO Sources VALUES ('CUSTOM', 'Custom meals and recipes', '1', " & Blank
     End Sub
 
     Public Function Import(ByVal strSource As String, ByVal strFileName As String) As Boolean
+        CreateNew()
         Dim cnImp As SQLiteConnection = New SQLiteConnection(ConnectionStringPrefix & "Recipes.db;Pooling=false")
         ' Opens its own connection to the same Recipes.db, so the module's shared connection is
         ' not used. Returns False only for SQLiteException; any other exception reaches the

@@ -12,6 +12,7 @@ Public Class DeleteFoods
 
         ' With Pooling=false, Close releases the database file instead of keeping the connection
         ' open in a pool.
+        Data_Foods.CreateNew()
         conFoods = New SQLiteConnection(ConnectionStringPrefix & "Foods.db;Pooling=false")
 
         ' The LEFT OUTER JOIN keeps sources that have no foods. Count(Food_ID) skips the resulting

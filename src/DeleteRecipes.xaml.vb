@@ -13,6 +13,7 @@ Public Class DeleteRecipes
 
         ' With Pooling=false, Close releases the database file instead of keeping the connection
         ' open in a pool.
+        Data_Recipes.CreateNew()
         conRecipes = New SQLiteConnection(ConnectionStringPrefix & "Recipes.db;Pooling=false")
 
         ' The LEFT OUTER JOIN keeps sources that have no meals. Count(Meal_ID) skips the resulting

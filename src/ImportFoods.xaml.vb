@@ -61,6 +61,7 @@ Partial Public Class ImportFoods
 
     Private Sub cmdImport_Click(sender As Object, e As RoutedEventArgs) Handles cmdImport.Click
         ' With pooling off, Close releases the Foods.db file instead of keeping it in a pool.
+        Data_Foods.CreateNew()
         Dim conn As New SQLiteConnection(ConnectionStringPrefix & "Foods.db;Pooling=false")
         Dim strCommand As String = vbCrLf & "PRAGMA foreign_keys = 1;" & vbCrLf & _
             "ATTACH DATABASE @sourceFile AS sourcedb;" & vbCrLf & _

@@ -55,15 +55,12 @@ Public Class RecipesTests
         Assert.Equal(0L, ReadScalar("Recipes.db", "SELECT Count(*) FROM Categories"))
     End Sub
 
-    <Fact>
-    Public Sub ImportMergesACategoryOfTheSameName()
-        Data_Recipes.Initialize()
-        Dim cat As DataRow = Data_Recipes.Dataset.Tables("Categories").NewRow
-        cat("Category") = "Breakfast"
-        Data_Recipes.Dataset.Tables("Categories").Rows.Add(cat)
-        Data_Recipes.Dispose()
-
-        ' A recipe file of the same format, whose categories are numbered from 65536.
+    ''' <summary>
+    ''' A recipe file of the same format, whose categories are numbered from 65536. It is made
+    ''' from the data folder's Recipes.db, which is created when missing.
+    ''' </summary>
+    Private Function AcmeRecipeFile() As String
+        Data_Recipes.CreateNew()
         Dim strFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "belsavex-import.db")
         IO.File.Copy(BasePath & "Recipes.db", strFile, True)
         Using cn As New SQLiteConnection("data source=" & strFile & ";Pooling=false")
@@ -74,7 +71,35 @@ INSERT INTO Categories VALUES (65536, 'Breakfast'), (65537, 'Soups');
 INSERT INTO Meals (Meal_ID, [Desc], fkCategory_ID, Source) VALUES (1000, 'Porridge', 65536, 'ACME'), (1001, 'Broth', 65537, 'ACME');
 INSERT INTO MealEntries (_Meal_ID, FoodDesc) VALUES (1000, 'Oats');", cn)
         End Using
+        Return strFile
+    End Function
 
+    <Fact>
+    Public Sub ImportIntoAFolderWithoutRecipesDbKeepsTheImportedFile()
+        Dim strFile As String = AcmeRecipeFile()
+        EmptyDataFolder()
+
+        Assert.True(Data_Recipes.Import("ACME", strFile))
+
+        Assert.Equal(2L, ReadScalar("Recipes.db", "SELECT Count(*) FROM Meals WHERE Source = 'ACME'"))
+        Using cn As New SQLiteConnection("data source=" & strFile & ";Pooling=false")
+            cn.Open()
+            Using cmd As New SQLiteCommand("SELECT Count(*) FROM Sources WHERE Source = 'ACME'", cn)
+                Assert.Equal(1L, cmd.ExecuteScalar())
+            End Using
+        End Using
+        IO.File.Delete(strFile)
+    End Sub
+
+    <Fact>
+    Public Sub ImportMergesACategoryOfTheSameName()
+        Data_Recipes.Initialize()
+        Dim cat As DataRow = Data_Recipes.Dataset.Tables("Categories").NewRow
+        cat("Category") = "Breakfast"
+        Data_Recipes.Dataset.Tables("Categories").Rows.Add(cat)
+        Data_Recipes.Dispose()
+
+        Dim strFile As String = AcmeRecipeFile()
         Assert.True(Data_Recipes.Import("ACME", strFile))
         IO.File.Delete(strFile)
 
