@@ -1308,13 +1308,23 @@ Public Class Journal
         If IsNumeric(Portion) = True Then
             row("FoodPortion") = CDbl(Portion)
         End If
-        ' Each nutrient is rounded to one decimal. Math.Round gets the raw column value, so these
-        ' columns need numeric values.
-        row("FoodKcals") = Math.Round(rowview2.Item("Kcals"), 1)
-        row("FoodProtein") = Math.Round(rowview2.Item("Protein"), 1)
-        row("FoodCarbs") = Math.Round(rowview2.Item("Carbs"), 1)
-        row("FoodFat") = Math.Round(rowview2.Item("Fat"), 1)
-        row("FoodAlcohol") = Math.Round(rowview2.Item("Alcohol"), 1)
+        ' Each nutrient is rounded to one decimal. A null or non-numeric value leaves its column
+        ' DBNull.
+        If IsNumeric(rowview2.Item("Kcals")) Then
+            row("FoodKcals") = Math.Round(rowview2.Item("Kcals"), 1)
+        End If
+        If IsNumeric(rowview2.Item("Protein")) Then
+            row("FoodProtein") = Math.Round(rowview2.Item("Protein"), 1)
+        End If
+        If IsNumeric(rowview2.Item("Carbs")) Then
+            row("FoodCarbs") = Math.Round(rowview2.Item("Carbs"), 1)
+        End If
+        If IsNumeric(rowview2.Item("Fat")) Then
+            row("FoodFat") = Math.Round(rowview2.Item("Fat"), 1)
+        End If
+        If IsNumeric(rowview2.Item("Alcohol")) Then
+            row("FoodAlcohol") = Math.Round(rowview2.Item("Alcohol"), 1)
+        End If
         row("UOMDesc") = UOMDesc
         row("UOMFactor") = UOMFactor
         If String.IsNullOrEmpty(Notes) = False Then

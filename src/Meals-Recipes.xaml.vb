@@ -287,6 +287,7 @@ Public Class MealsRecipes
             ' Without the journal page, favourites stay disabled and dvFavorites, dtFavs and
             ' daFavs stay Nothing.
             tabitemFavs.IsEnabled = False
+            cmdAdd2Fav.IsEnabled = False
         Else
             dvFavorites = p.Favs_View
             listFavorites.ItemsSource = dvFavorites
