@@ -1310,21 +1310,11 @@ Public Class Journal
         End If
         ' Each nutrient is rounded to one decimal. A null or non-numeric value leaves its column
         ' DBNull.
-        If IsNumeric(rowview2.Item("Kcals")) Then
-            row("FoodKcals") = Math.Round(rowview2.Item("Kcals"), 1)
-        End If
-        If IsNumeric(rowview2.Item("Protein")) Then
-            row("FoodProtein") = Math.Round(rowview2.Item("Protein"), 1)
-        End If
-        If IsNumeric(rowview2.Item("Carbs")) Then
-            row("FoodCarbs") = Math.Round(rowview2.Item("Carbs"), 1)
-        End If
-        If IsNumeric(rowview2.Item("Fat")) Then
-            row("FoodFat") = Math.Round(rowview2.Item("Fat"), 1)
-        End If
-        If IsNumeric(rowview2.Item("Alcohol")) Then
-            row("FoodAlcohol") = Math.Round(rowview2.Item("Alcohol"), 1)
-        End If
+        For Each strNutrient As String In {"Kcals", "Protein", "Carbs", "Fat", "Alcohol"}
+            If IsNumeric(rowview2.Item(strNutrient)) Then
+                row("Food" & strNutrient) = Math.Round(rowview2.Item(strNutrient), 1)
+            End If
+        Next
         row("UOMDesc") = UOMDesc
         row("UOMFactor") = UOMFactor
         If String.IsNullOrEmpty(Notes) = False Then
