@@ -29,6 +29,7 @@ Module Data_Recipes
         'Enforce Foreign Key constraint
         cmdUpdate = New SQLiteCommand("PRAGMA foreign_keys = ON", Connection)
         cmdUpdate.ExecuteNonQuery()
+        cmdUpdate.Dispose()
 
         ' Only meals with a null Meal_ID pass this filter, so normally the table gets its columns
         ' but no stored meals.
@@ -290,25 +291,19 @@ INSERT INTO Sources VALUES ('CUSTOM', 'Custom meals and recipes', '1', " & Blank
         Dim cnImp As SQLiteConnection = New SQLiteConnection(ConnectionStringPrefix & "Recipes.db;Pooling=false")
         ' Opens its own connection to the same Recipes.db, so the module's shared connection is
         ' not used. Returns False only for SQLiteException; any other exception reaches the
-        ' caller.
+        ' caller. The delete and the inserts are one transaction, so a failed insert leaves the
+        ' old source as it was. Foreign keys stay on, so the tables go in parents first.
         Dim strSQL = "
 PRAGMA foreign_keys = 1;
 ATTACH DATABASE @FileName AS sourcedb;
+BEGIN;
 DELETE FROM Sources WHERE Source = @Source;
-VACUUM;
-PRAGMA foreign_keys = 0;
-BEGIN;
+INSERT INTO Sources SELECT * FROM sourcedb.Sources;
+INSERT INTO Categories SELECT * FROM sourcedb.Categories;
 INSERT INTO Meals SELECT * FROM sourcedb.Meals;
-COMMIT;
-BEGIN;
 INSERT INTO MealEntries SELECT * FROM sourcedb.MealEntries;
 COMMIT;
-BEGIN;
-INSERT INTO Categories SELECT * FROM sourcedb.Categories;
-COMMIT;
-BEGIN;
-INSERT INTO Sources SELECT * FROM sourcedb.Sources;
-COMMIT;
+VACUUM;
 DETACH sourcedb;"
         Dim cmdImp As SQLiteCommand = New SQLiteCommand(strSQL, cnImp)
         cmdImp.Parameters.AddWithValue("@FileName", strFileName)
