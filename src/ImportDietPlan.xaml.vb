@@ -39,6 +39,7 @@ Public Class ImportDietPlan
 
         'If user went to open a file get the connection and load in the options and show it on the window
         strFileName = OpenFileDialog.FileName
+        cmdImport.IsEnabled = False
         ' Fill opens and closes this connection itself, so no explicit Open is needed.
         Dim sourceConnection = New SQLiteConnection("data source=" & strFileName)
         Dim sourceDataSet As New DataSet
@@ -73,7 +74,7 @@ Public Class ImportDietPlan
             ' Import is enabled only after every field has loaded without an exception.
             cmdImport.IsEnabled = True
 
-        Catch ex As SQLiteException
+        Catch ex As Exception
             MsgBox("An error occured opening the database file. Please verify the file you selected and try again!" & vbCrLf & vbCrLf & ex.Message, vbCritical, "File Open Error")
         Finally
             sourceDA.Dispose()

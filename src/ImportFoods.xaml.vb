@@ -21,6 +21,7 @@ Partial Public Class ImportFoods
         If result = False Then Return
 
         strFileName = openFile.FileName
+        cmdImport.IsEnabled = False
         Dim sconn = New SQLiteConnection("data source=" & strFileName)
         Dim DataSet As New DataSet
         Dim DataAdapter As New SQLiteDataAdapter
@@ -47,7 +48,7 @@ Partial Public Class ImportFoods
             ' Import stays disabled until a Sources row has been read, so strFileName and
             ' strSource are set before cmdImport_Click runs.
             cmdImport.IsEnabled = True
-        Catch ex As SQLiteException
+        Catch ex As Exception
             MsgBox("An error occured opening the database file. Please verify the file you selected and try again!" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Critical, "File Open Error")
             Exit Sub
         Finally
@@ -63,23 +64,18 @@ Partial Public Class ImportFoods
         ' With pooling off, Close releases the Foods.db file instead of keeping it in a pool.
         Data_Foods.CreateNew()
         Dim conn As New SQLiteConnection(ConnectionStringPrefix & "Foods.db;Pooling=false")
+        ' The delete and the inserts are one transaction, so a failed insert leaves the old source
+        ' as it was. Foreign keys stay on, so the tables go in parents first.
         Dim strCommand As String = vbCrLf & "PRAGMA foreign_keys = 1;" & vbCrLf & _
             "ATTACH DATABASE @sourceFile AS sourcedb;" & vbCrLf & _
+            "BEGIN;" & vbCrLf & _
             "DELETE FROM Sources WHERE Source = @source;" & vbCrLf & _
-            "VACUUM;" & vbCrLf & _
-            "PRAGMA foreign_keys = 0;" & vbCrLf & _
-            "BEGIN;" & vbCrLf & _
+            "INSERT INTO Sources SELECT * FROM sourcedb.Sources;" & vbCrLf & _
             "INSERT INTO Food SELECT * FROM sourcedb.Food;" & vbCrLf & _
-            "COMMIT;" & vbCrLf & _
-            "BEGIN;" & vbCrLf & _
             "INSERT INTO UOM SELECT * FROM sourcedb.UOM;" & vbCrLf & _
-            "COMMIT;" & vbCrLf & _
-            "BEGIN;" & vbCrLf & _
             "INSERT INTO J_Food_UOM SELECT * FROM sourcedb.J_Food_UOM;" & vbCrLf & _
             "COMMIT;" & vbCrLf & _
-            "BEGIN;" & vbCrLf & _
-            "INSERT INTO Sources SELECT * FROM sourcedb.Sources;" & vbCrLf & _
-            "COMMIT;" & vbCrLf & _
+            "VACUUM;" & vbCrLf & _
             "DETACH sourcedb;"
 
         Dim command As New SQLiteCommand(strCommand, conn)

@@ -27,6 +27,7 @@ Public Class ImportRecipes
 
         'If user went to open a file get the connection and load in the details and show it on the window
         strFileName = OpenFileDialog.FileName
+        cmdImport.IsEnabled = False
         Dim sourceConnection = New SQLiteConnection("data source=" & strFileName)
         Dim sourceDataSet As New DataSet
         Dim sourceDA As New SQLiteDataAdapter
@@ -56,7 +57,7 @@ Public Class ImportRecipes
             ' Import is enabled only after every field has loaded without an exception.
             cmdImport.IsEnabled = True
 
-        Catch ex As SQLiteException
+        Catch ex As Exception
             MsgBox("An error occured opening the database file. Please verify the file you selected and try again!" & vbCrLf & vbCrLf & ex.Message, vbCritical, "File Open Error")
         Finally
             sourceDA.Dispose()
