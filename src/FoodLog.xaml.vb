@@ -240,8 +240,12 @@ Public Class AddEditFoodItem
         ' FoodSources whose Source matches the text exactly.
         If IsNothing(bytePhoto) Then
             ' Single quotes are doubled so the text stays one RowFilter literal, for example
-            ' O'Brien becomes 'O''Brien'.
+            ' O'Brien becomes 'O''Brien'. With no such row there is no picture to show.
             dvFoodSources.RowFilter = "Source = '" & txtSource.Text.Replace("'", "''") & "'"
+            If dvFoodSources.Count = 0 Then
+                foodPic.ImageSource = Nothing
+                Exit Sub
+            End If
             bytePic = dvFoodSources(0)("SourcePic")
         Else
             bytePic = bytePhoto

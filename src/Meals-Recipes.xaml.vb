@@ -349,7 +349,7 @@ Public Class MealsRecipes
             dblServings = dblRealServings  ' recipe makes "n" servings
             If dblTotalWt = 0 Then
                 ' total cals provided per serving
-                I = 0
+                I = 1
             Else
                 ' total cals provided per "n" servings (dblTotalWt * all)
                 I = 1
@@ -579,7 +579,12 @@ Public Class MealsRecipes
             dvMealsSources.RowFilter = "Source = '" & txtSource.Text.Replace("'", "''") & "'"
             ' With no photo of its own, the meal shows the picture of the first source row whose
             ' Source equals txtSource. Doubling quotes keeps a quote in the name from ending the
-            ' RowFilter literal. The filter stays set on the shared MealsSources view.
+            ' RowFilter literal. The filter stays set on the shared MealsSources view. With no such
+            ' row there is no picture to show.
+            If dvMealsSources.Count = 0 Then
+                foodPic.ImageSource = Nothing
+                Exit Sub
+            End If
             bytes = dvMealsSources(0)("SourcePic")
         Else
             bytes = bytePhoto
