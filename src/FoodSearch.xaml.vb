@@ -300,8 +300,8 @@ Public Class FoodSearch
         Dim FoodWhere As String = ""
         Dim SourceWhere As String = ""
         For intCtr As Integer = 0 To words.Length - 1
-            ' Double quotes
-            words(intCtr) = words(intCtr).Replace("'", "''")
+            ' Double quotes, and put LIKE's special characters [ ] * % in brackets
+            words(intCtr) = Text.RegularExpressions.Regex.Replace(words(intCtr).Replace("'", "''"), "[\[\]*%]", "[$0]")
             ' Now build filter
             FoodWhere = FoodWhere & "[DescBrand] LIKE '%" & words(intCtr) & "%'"
             If intCtr < words.Length - 1 Then

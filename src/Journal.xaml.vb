@@ -1186,8 +1186,8 @@ Public Class Journal
 
             'Delete just added rows from the journal from the Entries Table/Grid.
             While objGridEntries.SelectedItems.Count > 0
-                ' These deletions stay pending in the Entries table. Nothing in this method saves
-                ' them.
+                ' These deletions are written with the meal's entry below: adding that row runs
+                ' Entries_Adapter.Update on the whole Entries table.
                 CType(objGridEntries.SelectedItem, DataRowView).Delete()
             End While
 
@@ -1336,9 +1336,9 @@ Public Class Journal
         txtPlanName.Text = CStr(IIf(IsDBNull(dr.Item("PlanName")), "", dr.Item("PlanName")))
         txtFullName.Text = CStr(IIf(IsDBNull(dr.Item("Dietername")), "", dr.Item("DieterName")))
         ' ActivityLevelsView.Find needs that view sorted on the activity key. It returns -1 when
-        ' ActivityLevel isn't found.
+        ' ActivityLevel isn't found, and the box is then left blank.
         Dim intRowPos As Integer = wMain.page1.ActivityLevelsView.Find(dr.Item("ActivityLevel"))
-        txtActivityLevel.Text = CStr(wMain.page1.ActivityLevelsView.Item(intRowPos).Item("ActivityName"))
+        txtActivityLevel.Text = If(intRowPos = -1, "", CStr(wMain.page1.ActivityLevelsView.Item(intRowPos).Item("ActivityName")))
 
     End Sub
 

@@ -331,11 +331,12 @@ Public Class NewPlanWizard
 
     Private Sub cbCmInches_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cbCmInches.SelectionChanged
         If cbCmInches.SelectedValue = 1 Then
-            ' Clearing the feet box raises its TextChanged when it had text, and that
-            ' recalculates. Only the inches branch calls the update directly.
+            ' Clearing the feet box, and then the update below, recalculate with the height in
+            ' centimetres even when the feet box was already empty.
             txtFeet.Text = ""
             txtFeet.IsEnabled = False
             lblFeet.Foreground = New SolidColorBrush(ColorConverter.ConvertFromString("#808080"))
+            Update_BMR_TDEE()
         ElseIf cbCmInches.SelectedValue = 2 Then
             txtFeet.IsEnabled = True
             lblFeet.Foreground = New SolidColorBrush(ColorConverter.ConvertFromString("#000000"))

@@ -57,6 +57,8 @@ Partial Public Class RecipeReport
             Dim sqlDs As New DataSet("RecipeMealEntries")
             ' Fill opens the connection if it is closed and leaves it in the state it found it.
             sqlDa.Fill(sqlDs, "MealEntries")
+            sqlDa.Dispose()
+            sqlCmd.Dispose()
 
             'Add Total Cals Column
             '---------------------

@@ -180,6 +180,11 @@ Public Class Selector
 
         Dim drV As DataRowView = cbUOM.SelectedItem
 
+        If IsNothing(drV) Then
+            MsgBox("There is no unit of measure selected.", MsgBoxStyle.Exclamation, "Select Unit of Measure")
+            Exit Sub
+        End If
+
         'these are the return properties to the Daily Calendar container that are picked up in its ChildSelected_SelectFlagChanged() function
 
         txtUOMDesc = drV("Desc")

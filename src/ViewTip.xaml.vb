@@ -15,7 +15,9 @@ Public Class ViewTip
             flow.ColumnWidth = Printdialog.PrintableAreaWidth
             flow.PageHeight = Printdialog.PrintableAreaHeight
             Dim range As TextRange = New TextRange(flow.ContentStart, flow.ContentEnd)
-            ' The stream property is set from outside this page and must hold RTF.
+            ' The stream property is set from outside this page and must hold RTF. It is read from
+            ' the start, so the tip prints again on a second try.
+            stream.Position = 0
             range.Load(stream, DataFormats.Rtf)
             Dim paginator = DirectCast(flow, IDocumentPaginatorSource)
             Dim winTitle As String

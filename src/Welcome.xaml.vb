@@ -450,10 +450,10 @@ Public Class Welcome
             txtPlanDesc.Text = IIf(IsDBNull(.Item("PlanDesc")), "", .Item("PlanDesc"))
             txtFullName.Text = IIf(IsDBNull(.Item("DieterName")), "", .Item("DieterName"))
 
-            ' Find works because dvActivityLevels is sorted by Activity_ID. ActivityLevel must
-            ' match an Activity_ID: Find returns -1 otherwise, and the indexer below throws.
+            ' Find works because dvActivityLevels is sorted by Activity_ID. It returns -1 when
+            ' ActivityLevel matches no Activity_ID, and the box is then left blank.
             Dim row As Integer = dvActivityLevels.Find(.Item("ActivityLevel"))
-            txtActivityLevel.Text = dvActivityLevels(row)("ActivityName")
+            txtActivityLevel.Text = If(row = -1, "", dvActivityLevels(row)("ActivityName"))
 
         End With
         ' Update_CalorieGauge must run first, because it sets the FirstDate and LastDate that
