@@ -347,13 +347,8 @@ Public Class MealsRecipes
         Dim dblAlcohol As Double
         If ticUnknown.IsChecked = True Then
             dblServings = dblRealServings  ' recipe makes "n" servings
-            If dblTotalWt = 0 Then
-                ' total cals provided per serving
-                I = 1
-            Else
-                ' total cals provided per "n" servings (dblTotalWt * all)
-                I = 1
-            End If
+            ' total cals provided per serving, whatever the total weight
+            I = 1
         Else
             dblServings = 1 ' recipe makes 1 serving
             ' With a known weight this divisor turns totals into per-100 g values. For example,
