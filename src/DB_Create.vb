@@ -20,9 +20,9 @@ Module DB_Create
         Dim SQConnection = New SQLite.SQLiteConnection("data source=" + FilePath + ";Pooling=false")
         SQConnection.Open()
 
-        Dim newDB As New SQLite.SQLiteCommand(Sql, SQConnection)
-        newDB.ExecuteNonQuery()
-        newDB.Dispose()
+        Dim command As New SQLite.SQLiteCommand(Sql, SQConnection)
+        command.ExecuteNonQuery()
+        command.Dispose()
 
         SQConnection.Close()
         SQConnection.Dispose()

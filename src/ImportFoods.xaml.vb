@@ -41,8 +41,8 @@ Partial Public Class ImportFoods
             ' OnLoad decodes the bytes during EndInit, so the image doesn't need the stream
             ' afterwards.
             bitmapImage.CacheOption = BitmapCacheOption.OnLoad
-            Dim nImage As Byte() = SourceDataTable.Rows(0)("SourcePic")
-            bitmapImage.StreamSource = New IO.MemoryStream(nImage)
+            Dim byImage As Byte() = SourceDataTable.Rows(0)("SourcePic")
+            bitmapImage.StreamSource = New IO.MemoryStream(byImage)
             bitmapImage.EndInit()
             foodPic.ImageSource = bitmapImage
             ' Import stays disabled until a Sources row has been read, so strFileName and
