@@ -34,18 +34,18 @@ Module GetImage
             Dim binaryReader As New BinaryReader(memoryStream)
             Try
                 Dim bmpDecoder As BitmapDecoder = BitmapDecoder.Create(myStream, BitmapCreateOptions.None, BitmapCacheOption.None)
-                Dim bmpHeight As Integer = bmpDecoder.Frames(0).PixelWidth
-                Dim strCodec As Guid = bmpDecoder.CodecInfo.ContainerFormat
+                Dim bmpWidth As Integer = bmpDecoder.Frames(0).PixelWidth
+                Dim containerFormat As Guid = bmpDecoder.CodecInfo.ContainerFormat
                 myStream.Position = 0
                 Dim bmpImageInfo As New BitmapImage
                 bmpImageInfo.BeginInit()
-                If bmpHeight > 200 Then
+                If bmpWidth > 200 Then
                     bmpImageInfo.DecodePixelWidth = 200
                 End If
                 bmpImageInfo.CacheOption = BitmapCacheOption.None
                 bmpImageInfo.StreamSource = myStream
                 bmpImageInfo.EndInit()
-                Dim bmpEncoder As BitmapEncoder = BitmapEncoder.Create(strCodec)
+                Dim bmpEncoder As BitmapEncoder = BitmapEncoder.Create(containerFormat)
                 bmpEncoder.Frames.Add(BitmapFrame.Create(bmpImageInfo))
                 bmpEncoder.Save(memoryStream)
                 memoryStream.Position = 0
