@@ -12,7 +12,6 @@ Public Class MainWindow
     Public page1 As Welcome
     Public page2 As Journal
     Public page3 As Page3
-    Dim intRender As Integer
 
     Private Sub tbToolBar_Loaded(sender As Object, e As RoutedEventArgs) Handles tbToolBar.Loaded
 
@@ -722,11 +721,11 @@ Public Class MainWindow
             ' This requires page1 to exist. Backup and restore recreate it before returning.
             page1.TipsGrid.Visibility = Visibility.Visible
             ' These values are stored so that they load directly as Visibility at startup.
-            My.Settings.TipsVisibility = 0
+            My.Settings.TipsVisibility = Visibility.Visible
         Else
             picShowTips.Visibility = Visibility.Collapsed
             page1.TipsGrid.Visibility = Visibility.Collapsed
-            My.Settings.TipsVisibility = 2
+            My.Settings.TipsVisibility = Visibility.Collapsed
 
         End If
 

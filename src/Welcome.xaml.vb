@@ -472,7 +472,7 @@ Public Class Welcome
         If IsNothing(wMain.page2) = False Then
 
 
-            Dim dblAverage, dblPlannedDays As Double
+            Dim dblAverage As Double
 
             ' Filldata for Calorie Gauge
             Data_User.DailySum_Adapter.Fill(dsUser, "DailySum")
@@ -574,7 +574,7 @@ Public Class Welcome
         ' Check if a plan is selected
         If IsNothing(wMain.page2) = False Then
 
-            Dim CalorieField As String = ""
+            Dim strUnitName As String = ""
             Dim strKgLb As String = ""
 
             ' Find out if Kilograms or Pounds and generate needed information
@@ -600,10 +600,10 @@ Public Class Welcome
             Select Case intKgLb
                 Case 1
                     strKgLb = "WeightKg"
-                    CalorieField = "kilograms"
+                    strUnitName = "kilograms"
                 Case 2
                     strKgLb = "WeightLbs"
-                    CalorieField = "pounds"
+                    strUnitName = "pounds"
             End Select
 
             ' Every plotted row needs a value in the chosen weight column, since CDbl fails on
@@ -612,9 +612,9 @@ Public Class Welcome
             Dim arrDates() As String = sDataView.Cast(Of DataRowView).Select(Function(row) CStr(row("DayDate"))).ToArray
 
             lineSeries.Values = New ChartValues(Of Double)(arrWeight)
-            lineSeries.Title = "Weight in " & CalorieField
+            lineSeries.Title = "Weight in " & strUnitName
             AxisX.Labels = arrDates
-            AxisY.Title = "Weight in " & CalorieField
+            AxisY.Title = "Weight in " & strUnitName
 
         End If
     End Sub
