@@ -15,6 +15,6 @@ Public Class CalorieGauge
         If dblCalExcess > 1000 Then dblCalExcess = 1000
         ' Maps -1000..+1000 to 2..147 pixels; 0 gives 74.5, which CType rounds to 74.
         Dim lngPosition As Integer = CType((dblCalExcess + 1000) * 0.0725 + 2, Integer)
-        ProgNeedle.Margin = New Thickness(CType(lngPosition, Double), 0, 0, 0)        ' Adjust the graph
+        ProgNeedle.Margin = New Thickness(lngPosition, 0, 0, 0)        ' Adjust the graph
     End Sub
 End Class

@@ -310,16 +310,16 @@ Public Class NewPlanWizard
         If CStr(cbEquation.SelectedValue) = "" Then cbEquation.SelectedValue = 1
         listMNR.ItemsSource = dvMacroNutrientRatios
         'Hide all the controls
-        tab0.Visibility = 2
-        tab1.Visibility = 2
-        tab2.Visibility = 2
-        tab3.Visibility = 2
-        tab4.Visibility = 2
-        ctlBMR.Visibility = 2
-        lblEquation.Visibility = 1
-        cbEquation.Visibility = 1
-        txtDetails.Visibility = 1
-        horLine.Visibility = 1
+        tab0.Visibility = Visibility.Collapsed
+        tab1.Visibility = Visibility.Collapsed
+        tab2.Visibility = Visibility.Collapsed
+        tab3.Visibility = Visibility.Collapsed
+        tab4.Visibility = Visibility.Collapsed
+        ctlBMR.Visibility = Visibility.Collapsed
+        lblEquation.Visibility = Visibility.Hidden
+        cbEquation.Visibility = Visibility.Hidden
+        txtDetails.Visibility = Visibility.Hidden
+        horLine.Visibility = Visibility.Hidden
     End Sub
 
     Private Sub cbEquation_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cbEquation.SelectionChanged
@@ -358,17 +358,17 @@ Public Class NewPlanWizard
         End If
         tabWizard.SelectedIndex = intPage
         If intPage = 4 Then
-            ctlBMR.Visibility = 2
-            lblEquation.Visibility = 1
-            cbEquation.Visibility = 1
-            txtDetails.Visibility = 1
-            horLine.Visibility = 1
+            ctlBMR.Visibility = Visibility.Collapsed
+            lblEquation.Visibility = Visibility.Hidden
+            cbEquation.Visibility = Visibility.Hidden
+            txtDetails.Visibility = Visibility.Hidden
+            horLine.Visibility = Visibility.Hidden
         Else
-            ctlBMR.Visibility = 0
-            lblEquation.Visibility = 0
-            cbEquation.Visibility = 0
-            txtDetails.Visibility = 0
-            horLine.Visibility = 0
+            ctlBMR.Visibility = Visibility.Visible
+            lblEquation.Visibility = Visibility.Visible
+            cbEquation.Visibility = Visibility.Visible
+            txtDetails.Visibility = Visibility.Visible
+            horLine.Visibility = Visibility.Visible
         End If
         ' Set_Level is only called for the pages that show ctlBMR.
         If intPage > 0 And intPage < 4 Then
@@ -388,17 +388,17 @@ Public Class NewPlanWizard
         End If
         tabWizard.SelectedIndex = intPage
         If intPage = 0 Then
-            ctlBMR.Visibility = 2
-            lblEquation.Visibility = 1
-            cbEquation.Visibility = 1
-            txtDetails.Visibility = 1
-            horLine.Visibility = 1
+            ctlBMR.Visibility = Visibility.Collapsed
+            lblEquation.Visibility = Visibility.Hidden
+            cbEquation.Visibility = Visibility.Hidden
+            txtDetails.Visibility = Visibility.Hidden
+            horLine.Visibility = Visibility.Hidden
         Else
-            ctlBMR.Visibility = 0
-            lblEquation.Visibility = 0
-            cbEquation.Visibility = 0
-            txtDetails.Visibility = 0
-            horLine.Visibility = 0
+            ctlBMR.Visibility = Visibility.Visible
+            lblEquation.Visibility = Visibility.Visible
+            cbEquation.Visibility = Visibility.Visible
+            txtDetails.Visibility = Visibility.Visible
+            horLine.Visibility = Visibility.Visible
         End If
         If intPage > 0 And intPage < 4 Then
             ctlBMR.Set_Level(intPage)
@@ -457,13 +457,13 @@ Public Class NewPlanWizard
 
 #Region "Private Methods"
     Private Function Get_kg() As Double
-        Dim strWeight As Double
+        Dim dblWeight As Double
         Dim dblLBtoKG As Double = 1
         'Get the dieter's weight (convert to kgs if necessary)
-        strWeight = IIf(IsNumeric(txtWeight.Text), txtWeight.Text, 0)
+        dblWeight = IIf(IsNumeric(txtWeight.Text), txtWeight.Text, 0)
         If KgLb = 2 Then dblLBtoKG = 2.20462
         ' Non-numeric weight text counts as 0. In pounds, 154 lb / 2.20462 is about 69.85 kg.
-        Return strWeight / dblLBtoKG
+        Return dblWeight / dblLBtoKG
     End Function
 
     Private Function Get_cm() As Double
@@ -487,20 +487,18 @@ Public Class NewPlanWizard
 
     Private Function Get_loselbs() As Double
         Dim lbloseweight As Double
-        Dim dblLBtoKG As Double = 1
+        Dim dblKGtoLB As Double = 1
         'Get how much weight they want to lose per week (convert to lbs if necessary)
         lbloseweight = IIf(IsNumeric(txtLoseWeight.Text), txtLoseWeight.Text, 0)
         ' The result is always in pounds, so a kg goal is converted. For example, 0.5 kg becomes
         ' about 1.1 lb.
-        If LoseKgLb = 1 Then dblLBtoKG = 2.20462
-        Return lbloseweight * dblLBtoKG
+        If LoseKgLb = 1 Then dblKGtoLB = 2.20462
+        Return lbloseweight * dblKGtoLB
     End Function
 
 
     Private Function Get_BMR() As Double
         Dim intAge As Integer
-        Dim dblKG As Double
-        Dim dblCM As Double
         Dim dblBMR As Double = 0
 
         intAge = IIf(IsNumeric(txtAge.Text), txtAge.Text, 0) 'Get the age
