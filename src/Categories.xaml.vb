@@ -61,13 +61,13 @@ Public Class Categories
             ' this connection itself.
             Dim cn As New SQLiteConnection(DB_Connect.ConnectionStringPrefix & "Recipes.db;Pooling=false")
             Dim ds As New DataSet                                                                                           ' define dataSet
-            Dim cmdMode As New SQLiteCommand("SELECT * FROM [Meals] WHERE fkCategory_ID = @param1", cn)                     ' Read MEALS with selected ID ONLY
-            cmdMode.Parameters.AddWithValue("@param1", drvCat("Category_ID"))                                               ' Add selected category to parameter
-            Dim daMode As New SQLiteDataAdapter(cmdMode)                                                                    ' Construct the data adapter
-            daMode.Fill(ds, "Meals")                                                                                        ' Read the data from DB into dataset
+            Dim cmdMeals As New SQLiteCommand("SELECT * FROM [Meals] WHERE fkCategory_ID = @param1", cn)                     ' Read MEALS with selected ID ONLY
+            cmdMeals.Parameters.AddWithValue("@param1", drvCat("Category_ID"))                                               ' Add selected category to parameter
+            Dim daMeals As New SQLiteDataAdapter(cmdMeals)                                                                    ' Construct the data adapter
+            daMeals.Fill(ds, "Meals")                                                                                        ' Read the data from DB into dataset
             ' Empty filter keeps every row; meals are listed by description.
-            Dim dvMode As DataView = New DataView(ds.Tables("Meals"), "", "Desc ASC", DataViewRowState.CurrentRows)         ' Create the dataview
-            listMeals.ItemsSource = dvMode
+            Dim dvMeals As DataView = New DataView(ds.Tables("Meals"), "", "Desc ASC", DataViewRowState.CurrentRows)         ' Create the dataview
+            listMeals.ItemsSource = dvMeals
 
             listCategories.ScrollIntoView(listCategories.SelectedItem)                                                      ' Scroll newly selected item into view
             ' Returns focus to the list after an add or a programmatic selection so arrow keys

@@ -2,10 +2,7 @@ Imports System.Windows
 Imports System.Windows.Input
 
 Public Class CategoryPrompt
-    ''' <summary>
-    ''' Holds -1 for OK and 0 otherwise; VB converts True to -1, so OKCancel reads -1 back as True.
-    ''' </summary>
-    Private boolOkCancelFlag As Integer
+    Private boolOkCancelFlag As Boolean
 
     Public Property CatName As String
         Get
@@ -22,23 +19,23 @@ Public Class CategoryPrompt
             Return boolOkCancelFlag
         End Get
         Set(value As Boolean)
-            boolOkCancelFlag = CType(value, Integer)
+            boolOkCancelFlag = value
         End Set
     End Property
 
     Private Sub cmdOK_Click(sender As Object, e As RoutedEventArgs) Handles cmdOK.Click
-        boolOkCancelFlag = -1
+        boolOkCancelFlag = True
         Me.Close()
     End Sub
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         ' Reset here so closing by the title bar counts as Cancel.
-        boolOkCancelFlag = 0
+        boolOkCancelFlag = False
         txtCatName.Focus()
     End Sub
 
     Private Sub cmdCancel_Click(sender As Object, e As RoutedEventArgs) Handles cmdCancel.Click
-        boolOkCancelFlag = 0
+        boolOkCancelFlag = False
         Me.Close()
     End Sub
 
