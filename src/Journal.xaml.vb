@@ -14,10 +14,8 @@ Public Class Journal
     Private dvFavorites, dvAerobic, dvResistance As DataView
     Private rowview As DataRowView
     Private row As DataRow
-    Private theDate As DateTime
     Private sql As String
     Private intFind As Integer
-    Private strDBPath As String
     Private strCurrentDay, strCurrentDay1, strCurrentDay2, strCurrentDay3, strCurrentDay4 As String
     Private SetDateFlag As Boolean
     Private dr As DataRow
@@ -146,7 +144,7 @@ Public Class Journal
     End Sub
 
     Private Sub Navigate2Date(theDate As DateTime)
-        Dim oldRowCount As Boolean
+        Dim oldRowCount As Integer
 
         'Add DataRow with the new date to ds.Tables["Days"] if the date isn't found there
 
@@ -443,7 +441,7 @@ Public Class Journal
         txtQAdesc.Text = Nothing
         txtQAcals.Text = Nothing
         rb100g.IsChecked = True
-        Me.txtQAqty.Text = CStr(100)
+        Me.txtQAqty.Text = "100"
         txtQAdesc.Focus()
         UpdateQAtotalcals()
     End Sub
@@ -546,12 +544,12 @@ Public Class Journal
     End Sub
 
     Private Sub rb100g_Click(sender As Object, e As RoutedEventArgs) Handles rb100g.Click
-        Me.txtQAqty.Text = CStr(100)
+        Me.txtQAqty.Text = "100"
         UpdateQAtotalcals()
     End Sub
 
     Private Sub rbPortion_Click(sender As Object, e As RoutedEventArgs) Handles rbPortion.Click
-        Me.txtQAqty.Text = CStr(1)
+        Me.txtQAqty.Text = "1"
         UpdateQAtotalcals()
     End Sub
 
