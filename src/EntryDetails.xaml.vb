@@ -76,7 +76,7 @@ Public Class EntryDetails
 
     Public Property Notes As String
         Get
-            If Len(txtNotes.Text) > 0 Then Return CStr(txtNotes.Text)
+            If Len(txtNotes.Text) > 0 Then Return (txtNotes.Text)
             Return Nothing
 
         End Get

@@ -266,8 +266,8 @@ Public Class AddEditFoodItem
         dlgUOM.Owner = Me
         dlgUOM.WindowStartupLocation = Windows.WindowStartupLocation.CenterOwner
         ' Update the dialog size to incorporate display size factor
-        Dim numDisplayMult As New LayoutSize
-        numDisplayMult.Update(dlgUOM)
+        Dim newsize As New LayoutSize
+        newsize.Update(dlgUOM)
         dlgUOM.ShowDialog()
         ' This is copied even when no unit is picked, since the unit dialog can change units on
         ' its own.

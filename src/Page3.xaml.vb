@@ -134,10 +134,10 @@ Public Class Page3
     Private Sub cmdAddMeals_Click(sender As Object, e As RoutedEventArgs) Handles cmdAddMeals.Click
         Dim frmRecipes As New MealsRecipes
         Dim drNew As DataRow
-        Dim cmdInsert As SQLiteCommand
+        Dim cmdSelect As SQLiteCommand
         Dim dsMeals As DataSet
         Dim adapterMainMeals As SQLiteDataAdapter
-        Dim builderMainJournal As SQLiteCommandBuilder
+        Dim builderMainMeals As SQLiteCommandBuilder
 
         frmRecipes.Title = "Add Meal or Recipe"
 
@@ -161,14 +161,14 @@ Public Class Page3
         ' Only rows with a null _Meal_ID are selected, so the table gets its columns without
         ' loading another recipe's ingredients. The adapter then has a schema that the command
         ' builder can generate an INSERT from.
-        cmdInsert = New SQLiteCommand("SELECT * FROM MealEntries WHERE [_Meal_ID] IS NULL ", Data_Recipes.Connection)
-        adapterMainMeals = New SQLiteDataAdapter(cmdInsert)
+        cmdSelect = New SQLiteCommand("SELECT * FROM MealEntries WHERE [_Meal_ID] IS NULL ", Data_Recipes.Connection)
+        adapterMainMeals = New SQLiteDataAdapter(cmdSelect)
 
         'Get the Meals/Recipes.
         adapterMainMeals.Fill(dsMeals, "MealEntries")
         ' The builder attaches INSERT, UPDATE and DELETE commands to the adapter, so it must exist
         ' before the Update below. Brackets quote the column names.
-        builderMainJournal = New SQLiteCommandBuilder(adapterMainMeals) With {
+        builderMainMeals = New SQLiteCommandBuilder(adapterMainMeals) With {
             .QuotePrefix = "[",
             .QuoteSuffix = "]"
         }
@@ -304,9 +304,9 @@ Public Class Page3
             Me.listRecipes.Focus()
         End If
 
-        cmdInsert = Nothing
-        builderMainJournal.Dispose()
-        builderMainJournal = Nothing
+        cmdSelect = Nothing
+        builderMainMeals.Dispose()
+        builderMainMeals = Nothing
         adapterMainMeals.Dispose()
         adapterMainMeals = Nothing
         dsMeals.Dispose()
@@ -368,9 +368,9 @@ Public Class Page3
         adapterMainMeals.Fill(dsMeals, "MealEntries")
         ' This must be created before the Update below, or the adapter has no commands to save
         ' edited, added or removed ingredients.
-        Dim builderMainJournal As New SQLiteCommandBuilder(adapterMainMeals)
-        builderMainJournal.QuotePrefix = "["
-        builderMainJournal.QuoteSuffix = "]"
+        Dim builderMainMeals As New SQLiteCommandBuilder(adapterMainMeals)
+        builderMainMeals.QuotePrefix = "["
+        builderMainMeals.QuoteSuffix = "]"
 
         'Add the columns for the total calculations.
         dsMeals.Tables("MealEntries").Columns.Add("TotalCals", Type.GetType("System.Double"), "FoodKcals*UOMFactor*FoodPortion")
@@ -506,8 +506,8 @@ Public Class Page3
             Me.listRecipes.Focus()
         End If
 
-        builderMainJournal.Dispose()
-        builderMainJournal = Nothing
+        builderMainMeals.Dispose()
+        builderMainMeals = Nothing
         adapterMainMeals.Dispose()
         adapterMainMeals = Nothing
         dsMeals.Dispose()
@@ -552,11 +552,10 @@ Public Class Page3
         Dim drTemp As DataRow
         Dim iServings As Double
         Dim iWeight As Double
-        Dim bUseWeight As Boolean
+        Dim bWeightUnknown As Boolean
         Dim iServWeight As Double
         Dim frmRecipes As AddRecipe2Journal
         Dim iKcals As Double
-        Dim frmSelect As Journal = Application.Current.MainWindow.FindName("FoodPlannerMain").page2
 
         'Make sure something is selected.
         If Me.listRecipes.SelectedIndex = -1 Then
@@ -599,14 +598,14 @@ Public Class Page3
             iWeight = drv.Item("TotalWeight")
         End If
         If IsDBNull(drv.Item("WeightUnknown")) = True Then
-            bUseWeight = False
+            bWeightUnknown = False
         Else
             ' This holds WeightUnknown. True takes the servings-only branch, and False offers
             ' grams and servings.
-            bUseWeight = drv.Item("WeightUnknown")
+            bWeightUnknown = drv.Item("WeightUnknown")
         End If
 
-        If bUseWeight = True Then
+        If bWeightUnknown = True Then
             'Use default servings, because the weight is unknown.
             drTemp = dtUOM.NewRow
             drTemp.Item("ID") = 0
