@@ -262,7 +262,7 @@ Public Class AddEditFoodItem
 
     Private Sub cmdAddUOM_Click(sender As Object, e As RoutedEventArgs) Handles cmdAddUOM.Click
         Dim dlgUOM As New SelectUOM
-        dlgUOM.dsFoods2 = dsFoods
+        dlgUOM.dsFoods = dsFoods
         dlgUOM.Owner = Me
         dlgUOM.WindowStartupLocation = Windows.WindowStartupLocation.CenterOwner
         ' Update the dialog size to incorporate display size factor

@@ -600,22 +600,22 @@ Public Class FoodSearch
     Private Sub AdjustListWidth(list)
         Dim gridView As New GridView
         gridView = list.View
-        Dim x As New Decorator
-        x = VisualTreeHelper.GetChild(list, 0)
+        Dim dec As New Decorator
+        dec = VisualTreeHelper.GetChild(list, 0)
 
-        If x IsNot Nothing Then
-            Dim y As New ScrollViewer
-            y = x.Child
-            If y IsNot Nothing Then
-                Dim yy As New ItemsPresenter
-                yy = y.Content
-                If yy IsNot Nothing Then
+        If dec IsNot Nothing Then
+            Dim scroller As New ScrollViewer
+            scroller = dec.Child
+            If scroller IsNot Nothing Then
+                Dim ip As New ItemsPresenter
+                ip = scroller.Content
+                If ip IsNot Nothing Then
                     ' offset is an Integer, so each added column width is rounded.
                     Dim offset As Integer
                     For iCtr As Integer = 1 To gridView.Columns.Count - 1
                         offset = offset + gridView.Columns(iCtr).ActualWidth
                     Next
-                    gridView.Columns(0).Width = yy.ActualWidth - offset - 8
+                    gridView.Columns(0).Width = ip.ActualWidth - offset - 8
                 End If
             End If
         End If
@@ -624,7 +624,7 @@ Public Class FoodSearch
     Private Sub cmdEditFood_Click(sender As Object, e As RoutedEventArgs) Handles cmdEditFood.Click
         ' Launch new dialog to edit the selected item
         If listFoods.SelectedIndex = -1 Then
-            MsgBox("There is no item selected.", 48, "Edit Food Item")
+            MsgBox("There is no item selected.", MsgBoxStyle.Exclamation, "Edit Food Item")
         Else
             Dim wAddEditFoodItem As New AddEditFoodItem
             wAddEditFoodItem.ratioCarbs = dblRatioCarbs
@@ -879,19 +879,18 @@ Public Class FoodSearch
     Private Sub Delete_Food()
         ' Deletes selected food item
         If listFoods.SelectedIndex = -1 Then
-            MsgBox("There is no item selected.", 48, "Delete Food Item")
+            MsgBox("There is no item selected.", MsgBoxStyle.Exclamation, "Delete Food Item")
         Else
             Dim dvr As DataRowView = listFoods.SelectedItem
             ' Only CUSTOM foods may be deleted. The row is only marked deleted in the dataset and
             ' disappears from the CurrentRows view.
             If dvr!Source = "CUSTOM" Then
-                ' 1 + 32 is OK/Cancel with a question icon; 48 elsewhere is the exclamation icon.
-                If MsgBox("Are you sure you want to delete this item?", 1 + 32, "Delete Food Item") = MsgBoxResult.Ok Then
+                If MsgBox("Are you sure you want to delete this item?", MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "Delete Food Item") = MsgBoxResult.Ok Then
                     dvr.Delete()
                     ExecuteSearch()
                 End If
             Else
-                MsgBox("A non-custom Food Item cannot be deleted.", 48, "Delete Food Item")
+                MsgBox("A non-custom Food Item cannot be deleted.", MsgBoxStyle.Exclamation, "Delete Food Item")
             End If
         End If
     End Sub
@@ -899,7 +898,7 @@ Public Class FoodSearch
     Private Sub cmdEditMeals_Click(sender As Object, e As RoutedEventArgs) Handles cmdEditMeals.Click
         ' Launch new dialog to edit the selected item
         If listMeals.SelectedIndex = -1 Then
-            MsgBox("There is no item selected.", 48, "Edit Meal or Recipe")
+            MsgBox("There is no item selected.", MsgBoxStyle.Exclamation, "Edit Meal or Recipe")
         Else
             Dim wMealsRecipes As New MealsRecipes
             wMealsRecipes.Title = "Edit Meal or Recipe"
@@ -1176,9 +1175,9 @@ Public Class FoodSearch
     Private Sub Delete_Meals()
         ' Deletes selected item from meal lists
         If listMeals.SelectedIndex = -1 Then
-            MsgBox("There is no item selected.", 48, "Delete Meal or Recipe")
+            MsgBox("There is no item selected.", MsgBoxStyle.Exclamation, "Delete Meal or Recipe")
         Else
-            If MsgBox("Are you sure you want to delete this item?", 1 + 32, "Delete Meal or Recipe") = MsgBoxResult.Ok Then
+            If MsgBox("Are you sure you want to delete this item?", MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "Delete Meal or Recipe") = MsgBoxResult.Ok Then
                 ' Meals are deleted whatever their Source.
                 Dim drv As DataRowView = listMeals.SelectedItem
                 drv.Delete()
@@ -1190,7 +1189,7 @@ Public Class FoodSearch
     Private Sub cmdViewMeal_Click(sender As Object, e As RoutedEventArgs) Handles cmdViewMeal.Click
         ' Load and show meals and recipes report
         If listMeals.SelectedIndex = -1 Then
-            MsgBox("There is no item selected.", 48, "View Meal or Recipe")
+            MsgBox("There is no item selected.", MsgBoxStyle.Exclamation, "View Meal or Recipe")
         Else
             ' Load and show meals and recipes report
             Dim wRecipeReport As New RecipeReport

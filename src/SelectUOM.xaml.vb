@@ -7,7 +7,7 @@ Public Class SelectUOM
 
     Private dv As DataView
 
-    Public Property dsFoods2 As DataSet
+    Public Property dsFoods As DataSet
     Public ReadOnly Property UOM_ID As Long = -1
     Public ReadOnly Property Desc As String
     Public ReadOnly Property Factor As Double
@@ -25,7 +25,7 @@ Public Class SelectUOM
     ''' </summary>
     Private Sub Update_Filter()
         Dim strIDs As String = ""
-        For Each row As DataRow In dsFoods2.Tables("UOM").Select()
+        For Each row As DataRow In dsFoods.Tables("UOM").Select()
             strIDs = strIDs & "," & row("_UOM_ID")
         Next
         If strIDs <> "" Then dv.RowFilter = "UOM_ID NOT IN (" & strIDs.Substring(1) & ")"

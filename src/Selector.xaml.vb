@@ -7,16 +7,16 @@ Public Class Selector
     Private dv As DataView
     Private Kcals As Double
 
-    Private txtUOMDesc As String
+    Private strUOMDesc As String
     Private dblUOMFactor As Double
     Private boolSelectFlag As Boolean
 
     Public Property UOMDesc As String
         Get
-            Return txtUOMDesc
+            Return strUOMDesc
         End Get
         Set(value As String)
-            txtUOMDesc = value
+            strUOMDesc = value
         End Set
     End Property
 
@@ -96,7 +96,7 @@ Public Class Selector
 
     End Sub
 
-    Private Sub txtPortion_TextChanged() Handles txtPortion.ValueChanged
+    Private Sub txtPortion_ValueChanged() Handles txtPortion.ValueChanged
 
         'the update will be made from either changing the portion or changing the combo
 
@@ -187,7 +187,7 @@ Public Class Selector
 
         'these are the return properties to the Daily Calendar container that are picked up in its ChildSelected_SelectFlagChanged() function
 
-        txtUOMDesc = drV("Desc")
+        strUOMDesc = drV("Desc")
         dblUOMFactor = drV("Factor")
 
         ' Set after the unit values, so the container reads them when it reacts to the flag.
